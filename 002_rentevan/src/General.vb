@@ -878,7 +878,7 @@ Public Module [General]
                 If dd = TrapInt(dd, 1, 31) Then
                     ' DateSerial rolls an impossible day into the next month, so reading the day
                     ' back rejects it, including a leap day in a non-leap year.
-                    If dd = Day(DateSerial(yy, mm, dd)) Then
+                    If dd = DateSerial(yy, mm, dd).Day Then
                         aD = True
                     End If
                 End If
