@@ -42,7 +42,7 @@ Module DocScan
       SysLog.DailyLog = True
       SysLog.Application = "DocScan"
       SysLog.LogTarget = cLog.LogTargets.FILE
-      SysLog.Log(String.Format("{0} {1} starting.", My.Application.Info.AssemblyName, My.Application.Info.Version.ToString), cLog.EventTypes.INFORMATION, True)
+      SysLog.Log(String.Format("{0} {1} starting.", My.Application.Info.AssemblyName, My.Application.Info.Version.ToString), cLog.EventTypes.Info, True)
 
       'Crear el objeto de configuracion
       SysCfg = New cConfig

@@ -9,6 +9,7 @@ Public Class cConfig
         DataBase
         xml
         SQLClient
+        Registry
     End Enum
 
 #Region "Properties"
@@ -153,6 +154,11 @@ Public Class cConfig
                     ' The XML text is returned untrimmed, unlike the INI and database reads.
                     If xmlKey IsNot Nothing Then Return xmlKey.InnerText
                     Return Nothing
+                Case Locations.Registry
+                    ' The current user's settings of the program, named by Program's file name.
+                    ' The default vbNullChar marks a missing key, which reads as Nothing.
+                    str = GetSetting(IO.Path.GetFileName(Program), Section, Key, vbNullChar)
+                    If Not str.Equals(vbNullChar) Then Return str
             End Select
             Return Nothing
         End Get
@@ -252,6 +258,8 @@ Public Class cConfig
                     End If
                     xmlNode.InnerText = value
                     xmlDoc.Save(Program)
+                Case Locations.Registry
+                    SaveSetting(IO.Path.GetFileName(Program), Section, Key, value)
             End Select
         End Set
     End Property
@@ -366,6 +374,8 @@ Public Class cConfig
                 Else
                     DBReadFnc.Invoke(mSQLCommand)
                 End If
+            Case Locations.Registry
+                DeleteSetting(IO.Path.GetFileName(Program), Section, Key)
         End Select
     End Sub
 
