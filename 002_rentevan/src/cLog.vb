@@ -451,7 +451,7 @@ Public Class cLog
     Dim lLimitCopy As Long
     Dim lFileSize As Long
     Dim file As Long
-    Dim file2 As Long
+    Dim file2 As Integer
     Dim filebin() As Byte
     ' Daily logs are never trimmed here; they change file by date and are removed with the purge
     ' methods.
@@ -489,7 +489,7 @@ Public Class cLog
             file2 = FreeFile()
             'Opening temporanly file
             FileOpen(file2, lFileTmp, OpenMode.Binary, OpenAccess.Write)
-            FilePutObject(file2, filebin)
+            FilePut(file2, filebin)
             ' Both handles must be closed before Kill and Rename run on these files.
             FileClose(file)
             FileClose(file2)
