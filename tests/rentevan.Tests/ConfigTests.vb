@@ -45,6 +45,27 @@ Public Class ConfigTests
   End Sub
 
   ''' <summary>
+  ''' The File location keeps values in an INI file through kernel32's profile calls.
+  ''' </summary>
+  <Fact>
+  Public Sub FileLocationKeepsValuesInAnIniFile()
+    Dim cfg As New cConfig With {.Location = cConfig.Locations.File}
+    cfg.SetProgram(IO.Path.Combine(folder, "Tool.exe"))
+    cfg.Value("Scan", "Input") = "C:\in"
+    cfg.Value("Scan", "Empty") = ""
+    cfg.Value("Other", "Input") = "x"
+    cfg.Value("Scan", "Input") = "D:\in"
+    Dim again As New cConfig With {.Location = cConfig.Locations.File, .Program = cfg.Program}
+    Assert.Equal("D:\in", again.Value("scan", "INPUT"))
+    Assert.Equal("", again.Value("Scan", "Empty", "def"))
+    Assert.Null(again.Value("Scan", "Missing"))
+    Assert.Equal("def", again.Value("Scan", "Missing", "def"))
+    again.DelKey("Scan", "Input")
+    Assert.Null(cfg.Value("Scan", "Input"))
+    Assert.Equal("x", cfg.Value("Other", "Input"))
+  End Sub
+
+  ''' <summary>
   ''' A caller's own data layer, as DataBase location expects it: OpenSnapshot gives a result with
   ''' EOF and Item, Execute runs a statement. This one keeps the table in SQLite.
   ''' </summary>
