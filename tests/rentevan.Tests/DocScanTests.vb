@@ -9,6 +9,7 @@ Public Class DocScanTests
     Dim programFolder As String = IO.Path.GetDirectoryName(GetType(frmScan).Assembly.Location)
     Dim inFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "in")
     Dim outFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "out")
+    If GetAllSettings("rentevanDocScan.Config.ini", "General") IsNot Nothing Then DeleteSetting("rentevanDocScan.Config.ini", "General")
     Try
       Drive(AddressOf DocScan.Main,
             Sub()
@@ -34,7 +35,7 @@ Public Class DocScanTests
             End Sub,
             Sub() Click(TopForm("frmScan"), "btnClose"))
     Finally
-      DeleteSetting(IO.Path.GetFileName(SysCfg.Program), "General")
+      DeleteSetting("rentevanDocScan.Config.ini", "General")
     End Try
   End Sub
 
