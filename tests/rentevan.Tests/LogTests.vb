@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 Public Class LogTests
 
   Private ReadOnly folder As String = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "logtests", Guid.NewGuid.ToString("N"))).FullName
