@@ -103,7 +103,9 @@ Public Class TdsSession
             Send(t)
         End Select
       Loop
-    Catch ex As IOException
+    Catch ex As Exception
+      ' A client that goes away, or sends what the stand-in cannot read, loses its connection.
+      If Not TypeOf ex Is IOException Then Console.Error.WriteLine(ex.Message)
     Finally
       client.Close()
     End Try
