@@ -157,11 +157,10 @@ Public Class cLog
           For Each logFile In logFiles
             Try
               ' This takes the 8 characters just before the 4-character ".log" extension, which is
-              ' the date stamp. Files whose stamp does not parse with DateFormat are left in
-              ' place.
+              ' the date stamp. Files whose stamp does not parse as yyyyMMdd are left in place.
               Dim extension As String = logFile.Substring(logFile.Length - 8 - 4, 8)
               Dim dateTimeLogFile As Date
-              If Date.TryParseExact(extension, DateFormat, DateTimeFormatInfo.InvariantInfo, DateTimeStyles.None, dateTimeLogFile) Then
+              If Date.TryParseExact(extension, "yyyyMMdd", DateTimeFormatInfo.InvariantInfo, DateTimeStyles.None, dateTimeLogFile) Then
                 Dim now As DateTime = DateTime.Now
                 Dim diferencia As TimeSpan = now.Subtract(dateTimeLogFile)
                 ' The stamp parses to midnight, and Days counts whole days only. With daysCount 7,
@@ -457,9 +456,8 @@ Public Class cLog
     ' methods.
     If Not Me.DailyLog Then
       ' TrimFileSize is in KB. With the defaults of 5120 KB and ratio 10, this keeps 5120 * 0.9 =
-      ' 4608 KB. A file is cut once it exceeds 4608 * 1024 = 4,718,592 bytes, not once it exceeds
-      ' TrimFileSize. A TrimRatio of 100 or a TrimFileSize of 0 gives 0 here, which turns trimming
-      ' off.
+      ' 4608 KB once the file exceeds TrimFileSize. A TrimRatio of 100 or a TrimFileSize of 0
+      ' gives 0 here, which turns trimming off.
       lLimitCopy = CLng(mTrimFileSize * ((100 - TrimRatio) / 100)) 'N° of KB of bytes that will be keep
       'If mTrimFileSize is lessthan 1024*TrimRatio then it makes no sense tu replace the file 
       'by another with only a few bytes, so FileSize = minimum value
@@ -477,7 +475,7 @@ Public Class cLog
         'Prevent Errors:
         If lFileSize > 0 Then
           'if FileSize > mTrimFileSize next block is executed
-          If lFileSize > lLimitCopy * 1024 Then
+          If lFileSize > mTrimFileSize * 1024 Then
             'File must be trimmed
             Dim targetSize As Long = lLimitCopy * 1024
             ' The array length sets how many bytes FileGet reads.
@@ -500,6 +498,7 @@ Public Class cLog
             TrimLog = True
           Else : FileClose(file)
           End If
+        Else : FileClose(file)
         End If
       End If
     End If

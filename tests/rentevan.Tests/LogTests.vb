@@ -35,28 +35,42 @@ Public Class LogTests
   End Sub
 
   ''' <summary>
-  ''' With TrimFileSize 2 KB and TrimRatio 50 a log past 1 KB keeps its last 1024 bytes, as text.
+  ''' With TrimFileSize 2 KB and TrimRatio 50 a log past 2 KB keeps its last 1024 bytes, as text;
+  ''' the next entry, under 2 KB, is appended.
   ''' </summary>
   <Fact>
-  Public Sub LongLogIsTrimmedToItsTextTail()
+  Public Sub LongLogIsTrimmedOnceToItsTextTail()
+    File.WriteAllText(IO.Path.Combine(folder, "trim.log"), String.Concat(Enumerable.Repeat("20240101 000000          Tester I " & New String("x"c, 48) & vbLf, 36)))
     Dim log As cLog = FileLog("trim.log")
     log.TrimFileSize = 2
     log.TrimRatio = 50
-    For i As Integer = 1 To 30
-      log.Log("line " & i.ToString("00") & " " & New String("x"c, 40))
-    Next
+    log.Log("first after")
     Dim lines As String() = LinesOf("trim.log")
     Assert.True(New FileInfo(IO.Path.Combine(folder, "trim.log")).Length < 1024 + 100)
-    Assert.Matches("^\d{8} \d{6}          Tester I line 30 x+$", lines(lines.Length - 2))
+    Assert.Matches("^\d{8} \d{6}          Tester I first after$", lines(lines.Length - 2))
     Assert.EndsWith(" I Log file trimmed.", lines.Last)
     Assert.All(lines.Skip(1), Sub(l) Assert.Matches("^\d{8} \d{6}          Tester I ", l))
     Assert.DoesNotContain(vbNullChar, String.Join("", lines))
+    log.Log("second after")
+    Dim appended As String() = LinesOf("trim.log")
+    Assert.Equal(lines.Length + 1, appended.Length)
+    Assert.EndsWith(" I second after", appended.Last)
+  End Sub
+
+  <Fact>
+  Public Sub TrimLogOnAnEmptyLogLetsTheNextEntryIn()
+    File.WriteAllText(IO.Path.Combine(folder, "empty.log"), "")
+    Dim log As cLog = FileLog("empty.log")
+    Assert.False(log.TrimLog())
+    log.Log("after the check")
+    Assert.EndsWith(" I after the check", LinesOf("empty.log").Single)
   End Sub
 
   <Fact>
   Public Sub PurgeFilesByAgeDeletesOnlyOldDatedFiles()
     Dim log As cLog = FileLog("app.log")
     log.DailyLog = True
+    log.DateFormat = "yyyy-MM-dd"
     log.Log("today")
     File.WriteAllText(IO.Path.Combine(folder, "app-20200101.log"), "old")
     File.WriteAllText(IO.Path.Combine(folder, "app-" & Date.Now.AddDays(-1).ToString("yyyyMMdd") & ".log"), "yesterday")
