@@ -776,6 +776,7 @@ Public Module [General]
         ' WorkingArea excludes the taskbar. Only the primary screen is used, whatever Container
         ' holds.
         Dim sL As Rectangle = Screen.PrimaryScreen.WorkingArea
+        Left = sL.Left : Top = sL.Top
         LX = sL.Right - sL.Left
         LY = sL.Bottom - sL.Top
         ' Clamping at 0 keeps a form larger than the working area from starting off the left or
@@ -863,9 +864,9 @@ Public Module [General]
         ' 1995, "07" gives 2007, "5" gives 2005, and an empty year part gives 2000.
         If Len(stm) < 4 Then
             If Val(stm) > 30 Then
-                yy = CInt(Left$("1900", 4 - Len(stm)) & stm)
+                yy = CInt(Val(Left$("1900", 4 - Len(stm)) & stm))
             Else
-                yy = CInt(Left$("2000", 4 - Len(stm)) & stm)
+                yy = CInt(Val(Left$("2000", 4 - Len(stm)) & stm))
             End If
         Else
             yy = CInt(Val(stm))

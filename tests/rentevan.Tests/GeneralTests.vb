@@ -58,6 +58,7 @@ Public Class GeneralTests
     Assert.Equal(DBNull.Value, Checkdate("29/02/2023", "dd/mm/yyyy"))
     Assert.Equal(DBNull.Value, Checkdate("31-12-2024", "dd/mm/yyyy"))
     Assert.Equal(DBNull.Value, Checkdate("31/13/2024", "dd/mm/yyyy"))
+    Assert.Equal(DBNull.Value, Checkdate("01/02/9x", "dd/mm/yy"))
   End Sub
 
   <Fact>
