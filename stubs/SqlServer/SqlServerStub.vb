@@ -2,8 +2,9 @@
 ' listens on 127.0.0.1 at the port given on its command line and speaks the part of the TDS
 ' protocol that Mono's SqlClient uses: PRELOGIN without encryption, LOGIN7 (any SQL login is
 ' accepted), SQL batches and sp_executesql calls. Every statement goes to SQLite, with the SQL
-' Server functions getdate and suser_sname added, and isnull( read as SQLite's ifnull( (SQLite
-' takes ISNULL for its own keyword).
+' Server functions getdate and suser_sname added, isnull( read as SQLite's ifnull( (SQLite
+' takes ISNULL for its own keyword), 0x literals read as blobs, and the text columns of CREATE
+' TABLE compared without regard to case, as SQL Server's default collation does.
 '
 ' Usage: mono SqlServerStub.exe PORT [DATABASE-FILE]     (no file: an in-memory database)
 Imports System.Net
@@ -326,7 +327,7 @@ Public Class TdsSession
     SyncLock DatabaseLock
       CurrentLogin = login
       Try
-        Using command As New SqliteCommand(RegularExpressions.Regex.Replace(sql, "\bisnull\s*\(", "ifnull(", RegularExpressions.RegexOptions.IgnoreCase), Database)
+        Using command As New SqliteCommand(ForSqlite(sql), Database)
           For Each p As KeyValuePair(Of String, Object) In parameters
             command.Parameters.AddWithValue(p.Key, p.Value)
           Next
@@ -352,6 +353,20 @@ Public Class TdsSession
       t.Done(&HFD, status, 0, Math.Max(changed, 0))
     End If
     Return t
+  End Function
+
+  ''' <summary>
+  ''' isnull( becomes ifnull(; 0x01FF outside quotes becomes X'01FF', which SQLite takes for bytes
+  ''' and not for a number; a char, varchar, nchar, nvarchar, text or ntext column that CREATE
+  ''' TABLE declares gets COLLATE NOCASE.
+  ''' </summary>
+  Private Shared Function ForSqlite(ByVal sql As String) As String
+    Const options As RegularExpressions.RegexOptions = RegularExpressions.RegexOptions.IgnoreCase
+    sql = RegularExpressions.Regex.Replace(sql, "\bisnull\s*\(", "ifnull(", options)
+    sql = RegularExpressions.Regex.Replace(sql, "'(?:[^']|'')*'|\b0x([0-9a-f]*)\b",
+                                           Function(m) If(m.Groups(1).Success, "X'" & m.Groups(1).Value & "'", m.Value), options)
+    Return RegularExpressions.Regex.Replace(sql, "\bCREATE\s+TABLE\b[^;]*",
+                                            Function(m) RegularExpressions.Regex.Replace(m.Value, "[(,]\s*(?:\[[^\]]*\]|\w+)\s+n?(?:(?:var)?char|text)\b(?:\s*\(\s*\d+\s*\))?", "$0 COLLATE NOCASE", options), options)
   End Function
 
   Private Enum Kind

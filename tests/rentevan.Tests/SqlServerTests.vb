@@ -49,7 +49,7 @@ Public Class SqlServerTests
   ''' </summary>
   <Fact>
   Public Sub ExecuteOverloadsWriteThroughEachKindOfConnection()
-    Assert.Equal(1, SQLDataAccess.Execute(cs, "INSERT INTO eventlog (type, source, event) VALUES ('I', 'exec', 1)"))
+    Assert.Equal(1, SQLDataAccess.Execute(cs, "INSERT INTO eventlog (type, source, event, data) VALUES ('I', 'exec', 1, " & SQLDataAccess.Binary2DB({0, 1, 255, 16}) & ")"))
     Dim cn As New SqlConnection(cs)
     Assert.Equal(1, SQLDataAccess.Execute(cn, "INSERT INTO eventlog (type, source, event) VALUES ('W', 'exec', 2)"))
     Assert.Equal(ConnectionState.Closed, cn.State)
@@ -71,6 +71,7 @@ Public Class SqlServerTests
     Assert.Equal(#3/4/2024 5:06:07 AM#, written(3)(1))
     Assert.Equal({1, 2, 3, 4}, written.Select(Function(r) CInt(r(2))))
     Assert.Equal(DBNull.Value, written(2)(3))
+    Assert.Equal(New Byte() {0, 1, 255, 16}, written(0)(3))
     Assert.Equal(New Byte() {1, 2}, written(3)(3))
   End Sub
 
@@ -102,7 +103,7 @@ Public Class SqlServerTests
     Assert.Equal(3, CInt(SQLDataAccess.GetScalar(cs, "SELECT count(*) FROM eventlog WHERE source = 'read'")))
     Assert.Equal("W", SQLDataAccess.GetScalar(cn, "SELECT type FROM eventlog WHERE source = 'read' AND event = 2"))
     Assert.Equal(ConnectionState.Closed, cn.State)
-    Assert.Equal(DBNull.Value, SQLDataAccess.GetScalar(cn, New SqlCommand("SELECT event FROM eventlog WHERE source = 'read' AND type = 'C'", cn)))
+    Assert.Equal(DBNull.Value, SQLDataAccess.GetScalar(cn, New SqlCommand("SELECT event FROM eventlog WHERE source = 'read' AND type = 'C'")))
     Assert.Equal(ConnectionState.Closed, cn.State)
     Assert.Null(SQLDataAccess.GetScalar(cs, "SELECT event FROM eventlog WHERE source = 'none'"))
   End Sub
@@ -146,11 +147,19 @@ Public Class SqlServerTests
     Assert.Equal("out", cfg.Value(section, "Output"))
   End Sub
 
+  ''' <summary>
+  ''' As on SQL Server, section and key match whatever their case.
+  ''' </summary>
   <Fact>
   Public Sub ConfigSqlClientOnAnOpenConnection()
     Using cn As New SqlConnection(cs)
       cn.Open()
-      ConfigJob(New cConfig With {.Location = cConfig.Locations.SQLClient, .dbConnection = cn}, "Direct")
+      Dim cfg As New cConfig With {.Location = cConfig.Locations.SQLClient, .dbConnection = cn}
+      ConfigJob(cfg, "Direct")
+      cfg.Value("Case", "Key") = "first"
+      cfg.Value("CASE", "key") = "second"
+      Assert.Equal("second", cfg.Value("case", "KEY"))
+      Assert.Equal(1, SQLDataAccess.GetScalar(cs, "SELECT count(*) FROM syscfg WHERE lower(cfg_section) = 'case'"))
     End Using
   End Sub
 

@@ -424,6 +424,7 @@ Namespace Database
                 Try
                     If (CN.State = ConnectionState.Closed) Then CN.Open()
 
+                    sqlCommand.Connection = CN
                     Return sqlCommand.ExecuteScalar()
 
                 Catch ex As Exception
