@@ -104,7 +104,7 @@ Public Module [App]
         Dim s As String
         s = [Assembly].GetEntryAssembly.Location
         ' Removes the folder and then the extension, so "...\Tool.exe" gives "Tool".
-        s = Mid$(s, InStrRev(s, "\") + 1)
+        s = Mid$(s, InStrRev(s, IO.Path.DirectorySeparatorChar) + 1)
         s = Mid$(s, 1, InStrRev(s, ".") - 1)
         Return s
     End Function
@@ -117,8 +117,8 @@ Public Module [App]
     Public Function ContainerModulePath() As String
         Dim s As String
         s = [Assembly].GetEntryAssembly.Location
-        ' The result keeps its trailing backslash.
-        s = Mid$(s, 1, InStrRev(s, "\"))
+        ' The result keeps its trailing folder separator.
+        s = Mid$(s, 1, InStrRev(s, IO.Path.DirectorySeparatorChar))
         Return s
     End Function
 

@@ -249,9 +249,9 @@ Public Class cLog
           ass = System.Reflection.Assembly.GetExecutingAssembly().Location
         Else : ass = String.Empty
         End If
-        ' The folder keeps its trailing backslash. With no assembly location, LastIndexOf gives -1
+        ' The folder keeps its trailing separator. With no assembly location, LastIndexOf gives -1
         ' and the path becomes empty.
-        _logPath = ass.Substring(0, ass.LastIndexOf("\") + 1)
+        _logPath = ass.Substring(0, ass.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
       Else : _logPath = FixFolder(value)
       End If
     End Set
@@ -311,11 +311,11 @@ Public Class cLog
       Return FixFolder(LogPath) & LogFileName
     End Get
     Set(value As String)
-      ' This splits at the last backslash, which stays with the folder: "C:\logs\app.log" gives
-      ' "C:\logs\" and "app.log". Without a backslash the folder part is empty, so LogPath resets
-      ' to the assembly folder and the whole value becomes the file name.
-      LogPath = Mid(value, 1, InStrRev(value, "\"))
-      LogFileName = Mid(value, InStrRev(value, "\") + 1)
+      ' This splits at the last folder separator, which stays with the folder: "C:\logs\app.log"
+      ' gives "C:\logs\" and "app.log". Without a separator the folder part is empty, so LogPath
+      ' resets to the assembly folder and the whole value becomes the file name.
+      LogPath = Mid(value, 1, InStrRev(value, IO.Path.DirectorySeparatorChar))
+      LogFileName = Mid(value, InStrRev(value, IO.Path.DirectorySeparatorChar) + 1)
     End Set
   End Property
   ''' <summary>
@@ -463,7 +463,7 @@ Public Class cLog
       'by another with only a few bytes, so FileSize = minimum value
       If (FullLogPath <> "") And (lLimitCopy <> 0) Then
         file = FreeFile()
-        ' This joins path and name directly, relying on LogPath ending in a backslash as its
+        ' This joins path and name directly, relying on LogPath ending in a separator as its
         ' setter leaves it.
         Dim lFileTmp As String = LogPath & LogFileName & ".tmp"
         ' Delete previous temporaly filelog if exists 
@@ -836,7 +836,7 @@ Public Class cLog
     Folder &= ""
     Folder = Folder.Trim
     ' An empty folder makes Substring throw here, so callers must pass a non-empty path.
-    If Folder.Substring(Folder.Length - 1, 1) <> "\" Then Folder &= "\"
+    If Folder.Substring(Folder.Length - 1, 1) <> IO.Path.DirectorySeparatorChar Then Folder &= IO.Path.DirectorySeparatorChar
     Return Folder
   End Function
 #End Region

@@ -66,6 +66,30 @@ Public Class LogTests
     Assert.EndsWith(" I after the check", LinesOf("empty.log").Single)
   End Sub
 
+  ''' <summary>
+  ''' Without LogPath the log goes to the program's folder (rentevan.dll's where the test host has no
+  ''' entry assembly) and is trimmed there; FullLogPath splits at the platform's separator.
+  ''' </summary>
+  <Fact>
+  Public Sub FoldersSplitAndJoinAtThePlatformSeparator()
+    Dim programFolder As String = IO.Path.GetDirectoryName(If(Reflection.Assembly.GetEntryAssembly(), GetType(cLog).Assembly).Location)
+    Dim path As String = IO.Path.Combine(programFolder, Guid.NewGuid.ToString("N") & ".log")
+    File.WriteAllText(path, New String("x"c, 3000) & vbLf)
+    Try
+      Dim log As New cLog With {.LogFileName = IO.Path.GetFileName(path), .TrimFileSize = 2, .TrimRatio = 50}
+      log.Log("in the program folder")
+      Assert.Equal(path, log.FullLogPath)
+      Assert.EndsWith(" I Log file trimmed.", File.ReadAllLines(path).Last)
+    Finally
+      File.Delete(path)
+    End Try
+    Dim full As cLog = FileLog("unused.log")
+    full.FullLogPath = IO.Path.Combine(folder, "slash.log")
+    Assert.Equal(IO.Path.Combine(folder, "slash.log"), full.FullLogPath)
+    full.Log("through the full path")
+    Assert.EndsWith(" I through the full path", LinesOf("slash.log").Single)
+  End Sub
+
   <Fact>
   Public Sub PurgeFilesByAgeDeletesOnlyOldDatedFiles()
     Dim log As cLog = FileLog("app.log")
