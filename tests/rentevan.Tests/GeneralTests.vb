@@ -146,6 +146,13 @@ Public Class GeneralTests
     Assert.Equal("NULL", SQLDataAccess.Str2DB("   "))
     Assert.Equal("NULL", SQLDataAccess.Str2DB(Nothing))
     Assert.Equal("'2024-01-02T03:04:05'", SQLDataAccess.Date2DB(#1/2/2024 3:04:05 AM#))
+    Dim culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+    Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("th-TH")
+    Try
+      Assert.Equal("'2024-01-02T03:04:05'", SQLDataAccess.Date2DB(#1/2/2024 3:04:05 AM#))
+    Finally
+      Globalization.CultureInfo.CurrentCulture = culture
+    End Try
     Assert.Equal("NULL", SQLDataAccess.Date2DB(Date.MinValue))
     Assert.Equal("NULL", SQLDataAccess.Date2DB(New Date?()))
     Assert.Equal("1", SQLDataAccess.Bit2DB(True))

@@ -474,10 +474,10 @@ Namespace Database
             If value = Nothing Then
                 Return "NULL"
             Else
-                ' Produces an ISO 8601 literal with a T between date and time, which SQL Server
-                ' reads the same way under any language or DATEFORMAT setting. Milliseconds are
-                ' dropped.
-                Return "'" & value.ToString("yyyy-MM-ddTHH:mm:ss") & "'"
+                ' Produces an ISO 8601 literal with a T between date and time, in the invariant
+                ' culture's calendar and separators, which SQL Server reads the same way under any
+                ' language or DATEFORMAT setting. Milliseconds are dropped.
+                Return "'" & value.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
             End If
         End Function
         Public Shared Function Bit2DB(ByVal b As Boolean) As String
