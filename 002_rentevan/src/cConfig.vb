@@ -375,6 +375,14 @@ Public Class cConfig
                 Else
                     DBReadFnc.Invoke(mSQLCommand)
                 End If
+            Case Locations.xml
+                Dim xmlDoc As New Xml.XmlDocument
+                Dim xmlKey As Xml.XmlNode
+                If (New IO.FileInfo(Program)).Exists Then
+                    xmlDoc.Load(Program)
+                    xmlKey = GetXmlNodeCI(GetXmlNodeCI(xmlDoc.DocumentElement, Section), Key)
+                    If xmlKey IsNot Nothing Then xmlKey.ParentNode.RemoveChild(xmlKey) : xmlDoc.Save(Program)
+                End If
             Case Locations.Registry
                 DeleteSetting(IO.Path.GetFileName(Program), Section, Key)
         End Select

@@ -21,6 +21,9 @@ Public Class ConfigTests
     Assert.Equal("10", again.Value("Size"))
     Assert.Null(again.Value("General", "Missing"))
     Assert.Null(again.Value("Other", "Color"))
+    again.DelKey("general", "COLOR")
+    Assert.Null(New cConfig With {.Program = cfg.Program}.Value("General", "Color"))
+    Assert.Equal("10", again.Value("Size"))
   End Sub
 
   <Fact>
