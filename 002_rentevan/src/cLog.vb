@@ -281,7 +281,7 @@ Public Class cLog
       ' after midnight with no stored state. Any folder part of mLogFileName is dropped and its
       ' extension replaced by ".log", so "trace.txt" becomes "trace-yyyyMMdd.log".
       If DailyLog = False Then Return mLogFileName
-      Dim lCadena As String = System.DateTime.Now.ToString("yyyyMMdd")
+      Dim lCadena As String = System.DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
       Dim logFileInfo As FileInfo = New FileInfo(mLogFileName)
       Dim result As String = logFileInfo.Name.Substring(0, logFileInfo.Name.Length -
                                                         logFileInfo.Extension.Length) & "-" & lCadena & ".log"
@@ -567,7 +567,6 @@ Public Class cLog
       'processing EventLog
       Try
         If (LogTarget And LogTargets.EventLog) <> 0 Then
-          ' Audit matches none of the checks below and leaves lTypeEvent at its default value 0.
           Dim lTypeEvent As EventLogEntryType
           If EventType = cLog.EventTypes.Critical Then
             lTypeEvent = EventLogEntryType.Error
@@ -577,6 +576,9 @@ Public Class cLog
           End If
           If EventType = cLog.EventTypes.Warning Then
             lTypeEvent = EventLogEntryType.Warning
+          End If
+          If EventType = cLog.EventTypes.Audit Then
+            lTypeEvent = EventLogEntryType.SuccessAudit
           End If
           ' The event source is the application name; EventLog.WriteEntry registers an unknown
           ' source on first use, which needs administrative rights.
@@ -620,7 +622,7 @@ Public Class cLog
               lUserName = "suser_sname()"
             Else : lUserName = "@user"
             End If
-            Dim mConnection As New SqlClient.SqlConnection(ConnectionString)
+            Using mConnection As New SqlClient.SqlConnection(ConnectionString)
             'executes in the most simple way
             mConnection.Open()
             ' TableName goes into the command text because SQL parameters carry only values. The
@@ -642,6 +644,7 @@ Public Class cLog
             mCommand.ExecuteNonQuery()
             mConnection.Close()
             mConnection.Dispose()
+            End Using
           End If
         End If
       Catch ex As Exception
@@ -717,6 +720,9 @@ Public Class cLog
           If EventType = cLog.EventTypes.Warning Then
             lTypeEvent = EventLogEntryType.Warning
           End If
+          If EventType = cLog.EventTypes.Audit Then
+            lTypeEvent = EventLogEntryType.SuccessAudit
+          End If
           WriteEvent(WriteEventViewer, Application, Message, lTypeEvent)
         End If
       Catch ex As Exception
@@ -746,7 +752,6 @@ Public Class cLog
       Try
         If (LogTarget And LogTargets.SqlServer) = LogTargets.SqlServer Then
           If Not ConnectionString Is Nothing Then
-            ' Here Audit matches no case and is stored with an empty type code.
             Dim aux As String = ""
             Select Case EventType
               Case EventTypes.Critical
@@ -755,9 +760,11 @@ Public Class cLog
                 aux = "I"
               Case EventTypes.Warning
                 aux = "W"
+              Case EventTypes.Audit
+                aux = "A"
             End Select
 
-            Dim mConnection As New SqlClient.SqlConnection(ConnectionString)
+            Using mConnection As New SqlClient.SqlConnection(ConnectionString)
             'executes in the most simple way
             mConnection.Open()
             Dim mCommand As New SqlClient.SqlCommand
@@ -776,6 +783,7 @@ Public Class cLog
             mCommand.ExecuteNonQuery()
             mConnection.Close()
             mConnection.Dispose()
+            End Using
           End If
         End If
       Catch ex As Exception

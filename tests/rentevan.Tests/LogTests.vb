@@ -28,8 +28,14 @@ Public Class LogTests
   Public Sub DailyLogWritesToADatedFile()
     Dim log As cLog = FileLog("trace.txt")
     log.DailyLog = True
-    log.Log("dated")
-    Dim name As String = "trace-" & Date.Now.ToString("yyyyMMdd") & ".log"
+    Dim culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+    Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("th-TH")
+    Try
+      log.Log("dated")
+    Finally
+      Globalization.CultureInfo.CurrentCulture = culture
+    End Try
+    Dim name As String = "trace-" & Date.Now.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & ".log"
     Assert.Equal(name, log.LogFileName)
     Assert.EndsWith(" I dated", LinesOf(name)(0))
   End Sub
@@ -147,11 +153,13 @@ Public Class LogTests
       Dim log As cLog = FileLog("unused.log")
       log.LogTarget = cLog.LogTargets.EventLog
       log.Log("to the event log", cLog.EventTypes.Warning)
+      log.Log("audited", cLog.EventTypes.Audit)
+      log.Log("audited too", cLog.EventTypes.Audit, "jose", "other-pc")
     Finally
       Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", Nothing)
     End Try
     Dim entries As String() = Directory.GetFiles(folder, "*.log", SearchOption.AllDirectories)
-    Assert.Contains(entries, Function(f) File.ReadAllText(f).Contains("to the event log"))
+    Assert.Equal({"audited", "audited too", "to the event log"}, entries.Select(Function(f) File.ReadAllLines(f).Last).OrderBy(Function(m) m))
   End Sub
 
   ''' <summary>

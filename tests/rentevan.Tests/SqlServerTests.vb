@@ -185,13 +185,26 @@ Public Class SqlServerTests
     log.Log("3 arguments", cLog.EventTypes.Critical, "jose", "other-pc")
     log.Log("4 audit", cLog.EventTypes.Audit, Nothing, Nothing)
     Dim logged As DataRow() = Rows("SELECT type, [user], computer, [description], event, category, [date] FROM eventlog WHERE source = 'SqlLog' ORDER BY [description]")
-    Assert.Equal({"W|scanner|scan-pc|1 no user", "I|maria|scan-pc|2 named user", "C|jose|other-pc|3 arguments", "|||4 audit"},
+    Assert.Equal({"W|scanner|scan-pc|1 no user", "I|maria|scan-pc|2 named user", "C|jose|other-pc|3 arguments", "A|||4 audit"},
                  logged.Select(Function(r) String.Join("|", r.ItemArray.Take(4))))
     Assert.All(logged, Sub(r)
                          Assert.Equal(1, r("event"))
                          Assert.Equal(DBNull.Value, r("category"))
                          Assert.InRange(CDate(r("date")), Date.Now.AddMinutes(-5), Date.Now.AddMinutes(5))
                        End Sub)
+  End Sub
+
+  ''' <summary>
+  ''' A failed insert gives its connection back, so with a pool of one the next entry still gets in.
+  ''' </summary>
+  <Fact>
+  Public Sub LogSqlServerTargetReleasesTheConnectionOfAFailedInsert()
+    Dim log As New cLog With {.LogTarget = cLog.LogTargets.SqlServer, .ConnectionString = cs & ";Max Pool Size=1;Connect Timeout=3", .Application = "PoolLog", .TableName = "missing"}
+    log.Log("lost")
+    log.Log("lost", cLog.EventTypes.Info, "jose", "other-pc")
+    log.TableName = "eventlog"
+    log.Log("kept")
+    Assert.Equal({"kept"}, Rows("SELECT [description] FROM eventlog WHERE source = 'PoolLog'").Select(Function(r) r(0)))
   End Sub
 
 End Class
