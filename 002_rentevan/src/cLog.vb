@@ -470,6 +470,7 @@ Public Class cLog
         If Dir(lFileTmp) <> "" Then Kill(lFileTmp)
         'Open file log as binary
         FileOpen(file, LogPath & LogFileName, OpenMode.Binary, OpenAccess.Read)
+        Try
         'Get filelength
         lFileSize = LOF(file)
         'Prevent Errors:
@@ -500,6 +501,11 @@ Public Class cLog
           End If
         Else : FileClose(file)
         End If
+        Catch
+          ' A failed read or temp-file open closes the log before the error goes up.
+          FileClose(file)
+          Throw
+        End Try
       End If
     End If
   End Function
