@@ -158,9 +158,9 @@ Public Class cLog
             Try
               ' This takes the 8 characters just before the 4-character ".log" extension, which is
               ' the date stamp. Files whose stamp does not parse as yyyyMMdd are left in place.
-              Dim extension As String = logFile.Substring(logFile.Length - 8 - 4, 8)
+              Dim dateStamp As String = logFile.Substring(logFile.Length - 8 - 4, 8)
               Dim dateTimeLogFile As Date
-              If Date.TryParseExact(extension, "yyyyMMdd", DateTimeFormatInfo.InvariantInfo, DateTimeStyles.None, dateTimeLogFile) Then
+              If Date.TryParseExact(dateStamp, "yyyyMMdd", DateTimeFormatInfo.InvariantInfo, DateTimeStyles.None, dateTimeLogFile) Then
                 Dim now As DateTime = DateTime.Now
                 Dim diferencia As TimeSpan = now.Subtract(dateTimeLogFile)
                 ' The stamp parses to midnight, and Days counts whole days only. With daysCount 7,
@@ -242,16 +242,16 @@ Public Class cLog
     End Get
     Set(value As String)
       If String.IsNullOrEmpty(value) Then
-        Dim ass As String
+        Dim assemblyLocation As String
         If Not System.Reflection.Assembly.GetEntryAssembly() Is Nothing Then
-          ass = System.Reflection.Assembly.GetEntryAssembly().Location()
+          assemblyLocation = System.Reflection.Assembly.GetEntryAssembly().Location()
         ElseIf Not System.Reflection.Assembly.GetExecutingAssembly() Is Nothing Then
-          ass = System.Reflection.Assembly.GetExecutingAssembly().Location
-        Else : ass = String.Empty
+          assemblyLocation = System.Reflection.Assembly.GetExecutingAssembly().Location
+        Else : assemblyLocation = String.Empty
         End If
         ' The folder keeps its trailing separator. With no assembly location, LastIndexOf gives -1
         ' and the path becomes empty.
-        _logPath = ass.Substring(0, ass.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+        _logPath = assemblyLocation.Substring(0, assemblyLocation.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
       Else : _logPath = FixFolder(value)
       End If
     End Set
@@ -281,10 +281,10 @@ Public Class cLog
       ' after midnight with no stored state. Any folder part of mLogFileName is dropped and its
       ' extension replaced by ".log", so "trace.txt" becomes "trace-yyyyMMdd.log".
       If DailyLog = False Then Return mLogFileName
-      Dim lCadena As String = System.DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
+      Dim lDateStamp As String = System.DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
       Dim logFileInfo As FileInfo = New FileInfo(mLogFileName)
       Dim result As String = logFileInfo.Name.Substring(0, logFileInfo.Name.Length -
-                                                        logFileInfo.Extension.Length) & "-" & lCadena & ".log"
+                                                        logFileInfo.Extension.Length) & "-" & lDateStamp & ".log"
       logFileInfo = Nothing
       Return result
     End Get
@@ -620,7 +620,7 @@ Public Class cLog
       Try
         If (LogTarget And LogTargets.SqlServer) = LogTargets.SqlServer Then
           If Not ConnectionString Is Nothing Then
-            Dim aux As String = EventType.ToString("f").Substring(0, 1).ToUpper
+            Dim typeCode As String = EventType.ToString("f").Substring(0, 1).ToUpper
             Dim lUserName As String
             ' Without a UserName, suser_sname() is placed in the statement so the server records
             ' the connection's login; otherwise the name is passed as the @user parameter.
@@ -640,7 +640,7 @@ Public Class cLog
             mCommand.CommandText = String.Format("insert into {0} (type,[date],source,category,event,[user],computer,[description],data ) " & _
                      "Values({1},{2},{3},{4},{5},{6},{7},{8},{9})", _
                      TableName, "@type", "getdate()", "@source", "NULL", 1, lUserName, "@computer", "@description", "NULL")
-            mCommand.Parameters.AddWithValue("@type", aux)
+            mCommand.Parameters.AddWithValue("@type", typeCode)
             mCommand.Parameters.AddWithValue("@source", Application)
             If lUserName = "@user" Then mCommand.Parameters.AddWithValue("@user", UserName)
             mCommand.Parameters.AddWithValue("@computer", Computer)
@@ -758,16 +758,16 @@ Public Class cLog
       Try
         If (LogTarget And LogTargets.SqlServer) = LogTargets.SqlServer Then
           If Not ConnectionString Is Nothing Then
-            Dim aux As String = ""
+            Dim typeCode As String = ""
             Select Case EventType
               Case EventTypes.Critical
-                aux = "C"
+                typeCode = cLogEventCritical
               Case EventTypes.Info
-                aux = "I"
+                typeCode = cLogEventInfo
               Case EventTypes.Warning
-                aux = "W"
+                typeCode = cLogEventWarning
               Case EventTypes.Audit
-                aux = "A"
+                typeCode = "A"
             End Select
 
             Using mConnection As New SqlClient.SqlConnection(ConnectionString)
@@ -779,7 +779,7 @@ Public Class cLog
             mCommand.CommandText = String.Format("insert into {0} (type,[date],source,category,event,[user],computer,[description],data ) " & _
                      "Values({1},{2},{3},{4},{5},{6},{7},{8},{9})", _
                      TableName, "@type", "getdate()", "@source", "NULL", 1, "@user", "@computer", "@description", "NULL")
-            mCommand.Parameters.AddWithValue("@type", aux)
+            mCommand.Parameters.AddWithValue("@type", typeCode)
             mCommand.Parameters.AddWithValue("@source", Application)
             ' User and computer come from the arguments, not from UserName and Computer. Nothing
             ' becomes NULL rather than suser_sname().
