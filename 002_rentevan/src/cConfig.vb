@@ -165,20 +165,20 @@ Public Class cConfig
         Set(ByVal value As String)
             Select Case mLocation
                 Case Locations.File
-                    WriteIni(Section, Key, value, [Program])
+                    WriteIni(Section, Key, value, Program)
                 Case Locations.DataBase
                     mDataType = VarType(value)
                     mSQLCommand = "SELECT cfg_value1,cfg_type FROM " & Table & " WHERE cfg_section=" & Str2DB(Section) & " AND cfg_key=" & Str2DB(Key)
                     dbResult = dbcfg.OpenSnapshot(mSQLCommand)
                     If dbResult.EOF Then
                         If mLocation = Locations.Default Then
-                            WriteIni(Section, Key, value, [Program])
+                            WriteIni(Section, Key, value, Program)
                         Else
-                            Dim Liczba As Integer
+                            Dim nextId As Integer
                             mSQLCommand = "SELECT max(cfg_rid) FROM " & Table & " "
                             dbResult = dbcfg.OpenSnapshot(mSQLCommand)
-                            If Not IsDBNull(dbResult.Item(0)) Then Liczba = dbResult.Item(0) + 1 Else Liczba = 1
-                            mSQLCommand = "INSERT INTO " & Table & " (cfg_rid,cfg_section,cfg_key,cfg_value1,cfg_type) VALUES (" & Liczba & "," & Str2DB(Section) & "," & Str2DB(Key) & "," & Str2DB(value) & "," & mDataType & ")"
+                            If Not IsDBNull(dbResult.Item(0)) Then nextId = dbResult.Item(0) + 1 Else nextId = 1
+                            mSQLCommand = "INSERT INTO " & Table & " (cfg_rid,cfg_section,cfg_key,cfg_value1,cfg_type) VALUES (" & nextId & "," & Str2DB(Section) & "," & Str2DB(Key) & "," & Str2DB(value) & "," & mDataType & ")"
                             dbcfg.Execute(mSQLCommand)
                         End If
                     Else
@@ -291,7 +291,7 @@ Public Class cConfig
         End Get
     End Property
 
-    Public Property [Section] As String
+    Public Property Section As String
         Get
             Return _section
         End Get
@@ -299,7 +299,7 @@ Public Class cConfig
             _section = value
         End Set
     End Property
-    Public Property [Program] As String
+    Public Property Program As String
         Get
             ' The path is built once and cached. A location of C:\App\Tool.exe gives
             ' C:\App\Tool.ini. A path with no dot makes LastIndexOf return -1 and Substring throw.
@@ -363,7 +363,7 @@ Public Class cConfig
             Case Locations.File
                 ' Passing Nothing as the value makes the profile API remove the key from the
                 ' section.
-                WritePrivateProfileString(Section, Key, Nothing, [Program])
+                WritePrivateProfileString(Section, Key, Nothing, Program)
             Case Locations.DataBase
                 mSQLCommand = String.Format("DELETE FROM {0} WHERE cfg_section={1} AND cfg_key={2}", Table, Str2DB(Section), Str2DB(Key))
                 dbcfg.Execute(mSQLCommand)
@@ -430,7 +430,7 @@ Public Class cConfig
                 sFilename = sFilename & ".ini"
         End Select
 
-        [Program] = sFilename
+        Program = sFilename
     End Sub
 
     Private Function LoadIni(ByVal section As String, ByVal keyName As String, ByVal file As String) As String
