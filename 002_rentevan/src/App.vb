@@ -7,7 +7,7 @@ Imports System.Net
 ''' Helper class for App Declaration code
 ''' </summary>
 ''' <remarks></remarks>
-Public Module [App]
+Public Module App
 
     ''' <summary>
     ''' Enumerator

@@ -5,7 +5,7 @@ Option Strict On
 ''' Helper class for MyApp
 ''' </summary>
 ''' <remarks></remarks>
-Public Module [General]
+Public Module General
 
     ''' <summary>
     ''' Compare all members of array
@@ -85,11 +85,11 @@ Public Module [General]
     ''' <remarks></remarks>
     Public Function Hex2Str(ByVal Value As String) As String
         ' Two hex digits per character: a 6-digit Value gives bounds 0 to 2.
-        Dim ret(CInt(Int(Value.Length) / 2 - 1)) As String
+        Dim ret(CInt(Value.Length / 2 - 1)) As String
         For i As Integer = 0 To ret.Length - 1
             ' HexNumber accepts digits in either case. Chr maps the byte through the ANSI code
             ' page, as Str2Hex's Asc does.
-            ret(i) = CStr(Chr(Byte.Parse(Value.Substring(i * 2, 2), Globalization.NumberStyles.HexNumber)))
+            ret(i) = Chr(Byte.Parse(Value.Substring(i * 2, 2), Globalization.NumberStyles.HexNumber))
         Next
         Return String.Join("", ret)
     End Function
@@ -204,7 +204,7 @@ Public Module [General]
         Dim IniPath As String = ""
         Dim args() As String = Environment.GetCommandLineArgs()
         ' Skips element 0, the program path, so only the user arguments are searched.
-        Dim cLine As String = [String].Join(
+        Dim cLine As String = String.Join(
             " ", args, 1, args.Length - 1)
         cLine = cLine.Trim()
         ' An explicit ini option wins. Otherwise the file in the application folder is used if
@@ -531,11 +531,11 @@ Public Module [General]
     ''' <param name="DateFormat"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function DateCheck(ByVal value As String, ByVal [DateFormat] As String()) As Date?
+    Public Function DateCheck(ByVal value As String, ByVal DateFormat As String()) As Date?
         Dim ret As Date
         ' Invariant culture and exact matching: value must fit one of the formats completely, so a
         ' single-digit day does not fit "dd".
-        If Date.TryParseExact(value, [DateFormat], Globalization.DateTimeFormatInfo.InvariantInfo, Globalization.DateTimeStyles.None, ret) Then
+        If Date.TryParseExact(value, DateFormat, Globalization.DateTimeFormatInfo.InvariantInfo, Globalization.DateTimeStyles.None, ret) Then
             Return ret
         Else
             ' In a Date? function this is a Date? with no value, not Date.MinValue.
@@ -580,9 +580,8 @@ Public Module [General]
         Dim lettersUpper As Integer
         Dim newPassw As String = String.Empty
         Dim randChar As String
-        Dim randInt As Integer = 0
         Dim totLetters As String = String.Empty
-        Dim totLength As String
+        Dim allLetters As String
 
         If lowerCase Then
             lettersLower = 1
@@ -605,7 +604,7 @@ Public Module [General]
         End If
 
         ' Snapshot of every enabled class, restored once all quotas are used up.
-        totLength = totLetters
+        allLetters = totLetters
 
         ' Quotas are drawn in order: digits first, then lower, upper and symbols. Each bound
         ' leaves one place for every class still at 1, so the quotas never sum past length. For
@@ -622,7 +621,7 @@ Public Module [General]
         For i As Integer = 1 To length
             ' After every quota reaches zero the counts go negative and never hit zero again, so
             ' the remaining characters come from any enabled class.
-            If totLetters.Length = 0 Then totLetters = totLength
+            If totLetters.Length = 0 Then totLetters = allLetters
             randChar = totLetters.Substring(GetRndInt(0, totLetters.Length - 1), 1)
             Select Case randChar
                 Case "U"
@@ -659,9 +658,8 @@ Public Module [General]
         Dim lettersUpper As Integer
         Dim newPassw As String = String.Empty
         Dim randChar As String
-        Dim randInt As Integer = 0
         Dim totLetters As String = String.Empty
-        Dim totLength As String
+        Dim allLetters As String
 
         If lowerCase Then
             lettersLower = 1
@@ -683,7 +681,7 @@ Public Module [General]
             totLetters = totLetters & "S"
         End If
 
-        totLength = totLetters
+        allLetters = totLetters
 
         ' Digits are drawn first from 1 to length minus one place for each other class. Every
         ' enabled class gets at least one character when length is at least the number of enabled
@@ -699,7 +697,7 @@ Public Module [General]
         For i As Integer = 1 To length
             ' Once all quotas are spent the pool is refilled. The counts are then negative and
             ' never remove a letter again, so the rest is spread over all enabled classes.
-            If totLetters.Length = 0 Then totLetters = totLength
+            If totLetters.Length = 0 Then totLetters = allLetters
             randChar = totLetters.Substring(GetRndInt(0, totLetters.Length - 1), 1)
             Select Case randChar
                 Case "U"
@@ -731,7 +729,7 @@ Public Module [General]
     ''' <remarks></remarks>
     Private Function ChooseChar(ByVal Chars As String) As String
         ' SecureRnd is below 1, so the index runs from 0 to Chars.Length - 1.
-        Return CType(Chars.Substring(CInt(Int(Chars.Length * SecureRnd())), 1), String)
+        Return Chars.Substring(CInt(Int(Chars.Length * SecureRnd())), 1)
     End Function
 
     ''' <summary>
@@ -742,11 +740,9 @@ Public Module [General]
     ''' <returns>Integer</returns>
     ''' <remarks></remarks>
     Private Function GetRndInt(ByVal Min As Integer, ByVal Max As Integer) As Integer
-        Dim myInt As Integer
         ' Flooring (Max - Min + 1) * [0, 1) + Min gives an inclusive range, e.g. Min 1 and Max 7
         ' yield 1 to 7.
-        myInt = CType(Int((Max - Min + 1) * SecureRnd() + Min), Integer)
-        Return myInt
+        Return CType(Int((Max - Min + 1) * SecureRnd() + Min), Integer)
     End Function
 
     ''' <summary>
@@ -827,7 +823,6 @@ Public Module [General]
     ''' <remarks>ATTENTION TO ACTIVATE DCOM (dcomcnfg)</remarks>
     Public Function CreateObjectX(ByVal ProgId As String, _
                                         Optional ByVal ServerName As String = Nothing) As Object
-        Dim tmp As String = ""
         Try
             If ServerName Is Nothing Then
                 Return CreateObject(ProgId)
@@ -838,7 +833,7 @@ Public Module [General]
         Catch ex As Exception
             ' The message is prefixed with ProgId, and the original exception is kept as
             ' InnerException.
-            Throw New Exception("(" & ProgId & tmp & ") - " & ex.Message, ex)
+            Throw New Exception("(" & ProgId & ") - " & ex.Message, ex)
         End Try
     End Function
 
@@ -851,7 +846,7 @@ Public Module [General]
     ''' <remarks></remarks>
     Public Function Checkdate(ByVal Value As String, _
                               ByVal DateFormat As String) As Object
-        Dim [ret] As Object
+        Dim ret As Object
         Dim aD As Boolean, dd, mm, yy As Integer
         Dim stm As String
         ' MaskStr keeps only the characters under the 'd' positions. The format is lowercased
@@ -897,12 +892,12 @@ Public Module [General]
             End If
         Next
         If aD = True Then
-            [ret] = DateSerial(yy, mm, dd)
+            ret = DateSerial(yy, mm, dd)
         Else
             ' Failure returns DBNull.Value, not Nothing.
-            [ret] = System.DBNull.Value
+            ret = System.DBNull.Value
         End If
-        Return [ret]
+        Return ret
     End Function
 
     ''' <summary>
