@@ -62,9 +62,6 @@ Namespace Database
         ''' semicolon.
         ''' </summary>
         Public Overloads Shared Function GetConnection(ByVal Server As String, ByVal Database As String, ByVal UserName As String, ByVal Password As String, ByVal IntegratedSecurity As Boolean) As SqlConnection
-            Dim result As SqlConnection
-            Dim strConnection As String
-
             Dim sb As New System.Text.StringBuilder
             sb.Append(String.Format("Data Source={0};", Server))
             ' Nothing also fails this test, so a missing database leaves out Initial Catalog and
@@ -79,9 +76,7 @@ Namespace Database
             Else
                 sb.Append(String.Format("User ID={0};Password={1};", UserName, Password))
             End If
-            strConnection = sb.ToString
-            result = New SqlConnection(strConnection)
-            Return result
+            Return New SqlConnection(sb.ToString)
         End Function
 #End Region
 
